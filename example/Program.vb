@@ -18,7 +18,7 @@ Module Program
 			End Try
 		Next
 		Dim active As Document = Commons1.ThisDocument()
-		Console.WriteLine("ThisDocument: " & If(active Is Nothing, "Nothing (locked)", active.Name))
+		Console.WriteLine("ThisDocument: " & If(active Is Nothing, "Nothing", active.Name))
 		For Each doc As Document In Application.DocumentManager
 			Console.WriteLine("Open: " & Commons1.ThisFileName(doc.Database))
 		Next
