@@ -23,17 +23,12 @@ Namespace Bricscad.ApplicationServices
 		Friend ReadOnly Items As New List(Of Document)
 		Public ReadOnly Property MdiActiveDocument As Document
 
-		''' <summary>Reads the drawing into a new document, named by its full path, and makes it the active
-		''' one; a drawing that is already open becomes the active one again.</summary>
+		''' <summary>Reads the drawing into a new document, named by its full path, and makes it the active one.</summary>
 		Public Function Open(fileName As String, [readOnly] As Boolean) As Document
-			Dim fullPath As String = Path.GetFullPath(fileName)
-			_MdiActiveDocument = Items.Find(Function(d) String.Equals(d.Name, fullPath, StringComparison.OrdinalIgnoreCase))
-			If _MdiActiveDocument Is Nothing Then
-				Dim data As New Database(False, False)
-				data.ReadDwgFile(fileName, FileOpenMode.OpenForReadAndAllShare, False, "")
-				_MdiActiveDocument = New Document(fullPath, data, [readOnly])
-				Items.Add(_MdiActiveDocument)
-			End If
+			Dim data As New Database(False, False)
+			data.ReadDwgFile(fileName, FileOpenMode.OpenForReadAndAllShare, False, "")
+			_MdiActiveDocument = New Document(Path.GetFullPath(fileName), data, [readOnly])
+			Items.Add(_MdiActiveDocument)
 			Return _MdiActiveDocument
 		End Function
 
