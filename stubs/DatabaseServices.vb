@@ -192,6 +192,7 @@ Namespace Teigha.DatabaseServices
 	End Class
 
 	Public Class Database
+		Implements IDisposable
 		Public ReadOnly Property TransactionManager As New TransactionManager
 		Public ReadOnly Property Filename As String = ""
 		Public Property RetainOriginalThumbnailBitmap As Boolean
@@ -243,6 +244,10 @@ Namespace Teigha.DatabaseServices
 
 		''' <summary>The files are read whole, so nothing stays open.</summary>
 		Public Sub CloseInput(closeFile As Boolean)
+		End Sub
+
+		''' <summary>The stand-in holds no native resources, so there is nothing to release.</summary>
+		Public Sub Dispose() Implements IDisposable.Dispose
 		End Sub
 
 		''' <summary>Block table with model and paper space, a layout for each, a paper space viewport, the

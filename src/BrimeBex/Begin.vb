@@ -132,6 +132,7 @@ Public Class Commons1
 			' document. It is Nothing when the file is read from disk instead.
 			For Each doc In Application.DocumentManager
 				If doc.Name.ToLower = dwgPath.ToLower Then
+					data.Dispose()
 					data = doc.Database
 					Return data
 				End If
@@ -157,6 +158,7 @@ Public Class Commons1
 		Catch ex As Exception
 			' Err.Raise throws, so callers get error 2411 rather than Nothing, and the original
 			' exception is not passed on.
+			data.Dispose()
 			Err.Raise(2411, , StringTable.GetString7())
 			Return Nothing
 		End Try
