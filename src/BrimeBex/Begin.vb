@@ -228,8 +228,8 @@ Public Class AcadDrawing
 			Return lout
 		End If
 		If Database.PaperSpaceVportId.IsNull Then
-			Dim ms As BlockTableRecord = _tr.GetObject(Database.CurrentSpaceId, OpenMode.ForRead)
-			lout = _tr.GetObject(ms.LayoutId, OpenMode.ForRead)
+			Dim currentSpace As BlockTableRecord = _tr.GetObject(Database.CurrentSpaceId, OpenMode.ForRead)
+			lout = _tr.GetObject(currentSpace.LayoutId, OpenMode.ForRead)
 		Else
 			Dim vp As Viewport = _tr.GetObject(Database.PaperSpaceVportId, OpenMode.ForRead)
 			Dim pp As BlockTableRecord = _tr.GetObject(vp.BlockId, OpenMode.ForRead)
