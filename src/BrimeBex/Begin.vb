@@ -269,8 +269,7 @@ Public Class AcadDrawing
 	''' </summary>
 	Public Function Blocks(Optional openmode As OpenMode = OpenMode.ForRead) As BlockTable
 		If _db Is Nothing Then Return Nothing
-		Blocks = _tr.GetObject(_db.BlockTableId, openmode)
-		Return Blocks
+		Return _tr.GetObject(_db.BlockTableId, openmode)
 	End Function
 
 	''' <summary>
