@@ -2,7 +2,7 @@ Imports BrimeBex
 Imports Bricscad.ApplicationServices
 Imports Teigha.DatabaseServices
 
-''' <summary>AcadDrawing's jobs on a drawing read into a hidden database, through the caller's transaction.</summary>
+''' <summary>AcadDrawing's lookups on a drawing read into a hidden database, through the caller's transaction.</summary>
 Public Class AcadDrawingTests
 	Private ReadOnly Data As Database = Commons1.OpenDwgAsHiddenDatabase(Drawings.Make())
 

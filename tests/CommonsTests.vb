@@ -1,7 +1,7 @@
 Imports BrimeBex
 Imports Bricscad.ApplicationServices
 
-''' <summary>Commons1's jobs, behind the licence check (locked), with the stand-in as the host.</summary>
+''' <summary>Commons1's calls, behind the licence check (locked), with the stand-in as the host.</summary>
 Public Class CommonsTests
 	Implements IDisposable
 

@@ -15,6 +15,6 @@ Friend Module Drawings
 	''' <summary>The extension pattern that the library reads through DxfIn, from its own getter.</summary>
 	Function DxfInExtension() As String
 		Dim table As Type = GetType(Commons1).Assembly.GetType("LookupStrings.StringTable")
-		Return CStr(table.GetMethod("GetString6").Invoke(Nothing, Nothing))
+		Return table.GetMethod("GetString6").Invoke(Nothing, Nothing)
 	End Function
 End Module
